@@ -1,0 +1,23 @@
+Public Class wns_dataLayer
+    Private objCn As classConnection
+    ''' <summary>
+    ''' Unlike the other data layers, this one does not call InitApplicationPrep before connecting.
+    ''' </summary>
+    Public Sub New(ByVal prdname As String)
+        initializeConnectionObject(prdname)
+        Dim ldbdata As String = getLocalData("DBNAME", "LOCAL")
+        objCn = New classConnection(ldbdata)
+    End Sub
+    Public Function getmessageList() As DataTable
+        Try
+            Dim dt As New DataTable
+            ' Returns every employee's REM_EMP_USERID, or Nothing on failure.
+            Return objCn.GetDataTable("SELECT REM_EMP_USERID FROM RSM_EMPLOYEE_MASTER", Nothing)
+        Catch ex As Exception
+
+        End Try
+    End Function
+    Public Function updateReadStatus(ByVal messageId As Integer)
+
+    End Function
+End Class
