@@ -18,6 +18,10 @@ Public Class wns_dataLayer
         End Try
     End Function
     Public Function updateReadStatus(ByVal messageId As Integer)
+        Try
+            objCn.ExecuteQry("update push_notify_list set PNL_READ_STS = 'Y' where PNL_ID = @id", True, New Dictionary(Of String, Object) From {{"@id", messageId}}, 30000)
+        Catch ex As Exception
 
+        End Try
     End Function
 End Class

@@ -101,4 +101,12 @@ Public Class DataLayerTests
     Sub wnsListsEveryUserId()
         Assert.Equal({"admin", "eve", "bot"}, Column(New wns_datalayer.wns_dataLayer("DE").getmessageList()))
     End Sub
+
+    <Fact>
+    Sub updateReadStatusMarksOneMessageRead()
+        SeedInbox()
+        Dim wns As New wns_datalayer.wns_dataLayer("DE")
+        wns.updateReadStatus(3)
+        Assert.Equal({"", "", "Y", ""}, Column(objCn.GetDataTable("select coalesce(pnl_read_sts,'') from push_notify_list order by pnl_id", Nothing)))
+    End Sub
 End Class
