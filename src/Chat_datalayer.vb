@@ -15,7 +15,7 @@ Public Class Chat_datalayer
             dtR = objCn.GetDataTable("Select REM_EMP_USERID,rem_emp_id from RSM_EMPLOYEE_MASTER WHERE REM_EMP_ID < 5001", Nothing)
             Return dtR
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Public Function getRoleNameWise() As DataTable
@@ -24,7 +24,7 @@ Public Class Chat_datalayer
             dtR = objCn.GetDataTable("SELECT rrm_role_name,RRM_ROLE_ID FROM RSM_ROLE_MASTER", Nothing)
             Return dtR
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -38,14 +38,13 @@ Public Class Chat_datalayer
             dtR = objCn.GetDataTable("select wcd_message, wcd_in_out_sts from wns_chat_dtl inner join wns_chat_hdr on wns_chat_dtl.wcd_hdr_id = wns_chat_hdr.wch_session_id where wns_chat_hdr.wch_session_id = " & CLng(sessionId) & " order by wns_chat_dtl.wcd_id asc", Nothing)
             Return dtR
         Catch ex As Exception
-
+            If TypeOf ex Is DbException Then Throw
         End Try
     End Function
 
     ''' <summary>
     ''' A sessionId of 0 starts a new session. Any other value reuses that session and creates its
-    ''' header only if it is missing. The function returns the session id used, or 0 if anything
-    ''' throws.
+    ''' header only if it is missing. The function returns the session id used.
     ''' </summary>
     Public Function insertChatInfo(ByVal sessionId As Long, ByVal message As String, ByVal inout As String, UserOrRoleId As String, ByVal routingKey As String) As Long
         Try
@@ -77,7 +76,7 @@ Public Class Chat_datalayer
             objCn.ExecuteQry(qry1, True, Nothing, 30000)
             Return sessionId
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Public Function getCustomerId() As String
@@ -88,7 +87,7 @@ Public Class Chat_datalayer
             ' Nothing is returned.
             Return dt.Rows(0)(0)
         Catch ex As Exception
-
+            If TypeOf ex Is DbException Then Throw
         End Try
     End Function
 
@@ -117,7 +116,7 @@ Public Class Chat_datalayer
             End If
             Return RoutingKey
         Catch ex As Exception
-
+            If TypeOf ex Is DbException Then Throw
         End Try
     End Function
 

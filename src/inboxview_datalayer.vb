@@ -10,10 +10,6 @@ Public Class inboxview_datalayer
 
     End Sub
 
-    ''' <summary>
-    ''' Any exception is swallowed and the function returns Nothing, so callers must check for
-    ''' Nothing before using the table.
-    ''' </summary>
     Public Function getmessageList() As DataTable
 
         Try
@@ -28,7 +24,7 @@ Public Class inboxview_datalayer
             End If
             Return dtR
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -43,7 +39,7 @@ Public Class inboxview_datalayer
             End If
             Return dtR
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -53,17 +49,17 @@ Public Class inboxview_datalayer
             ' employee 1, whatever the product.
             objCn.ExecuteQry("update rsm_employee_master set rem_notify_enbsts = '" & Replace(status, "'", "''") & "' where rem_emp_id = 1", True, Nothing, 30000)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
     Public Function isVisibleNotify() As String
 
         Try
-            ' Reads the flag that InsertOptional writes. On failure the function returns Nothing.
+            ' Reads the flag that InsertOptional writes.
             Return objCn.GetValueFromTbl("select rem_notify_enbsts from rsm_employee_master where REM_EMP_ID = 1", True, Nothing, 30)
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function

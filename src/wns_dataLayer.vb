@@ -11,17 +11,17 @@ Public Class wns_dataLayer
     Public Function getmessageList() As DataTable
         Try
             Dim dt As New DataTable
-            ' Returns every employee's REM_EMP_USERID, or Nothing on failure.
+            ' Returns every employee's REM_EMP_USERID.
             Return objCn.GetDataTable("SELECT REM_EMP_USERID FROM RSM_EMPLOYEE_MASTER", Nothing)
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Public Function updateReadStatus(ByVal messageId As Integer)
         Try
             objCn.ExecuteQry("update push_notify_list set PNL_READ_STS = 'Y' where PNL_ID = @id", True, New Dictionary(Of String, Object) From {{"@id", messageId}}, 30000)
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 End Class

@@ -27,13 +27,19 @@ Public Class DataLayerTests
 
     <Fact>
     Sub getListNameWiseListsEmployeesBelow5001()
-        Assert.Equal({"admin", "eve"}, Column(New Chat_datalayer("DE").getListNameWise()))
+        Dim chat As New Chat_datalayer("DE")
+        Assert.Equal({"admin", "eve"}, Column(chat.getListNameWise()))
+        Exec("drop table rsm_employee_master")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.getListNameWise())
     End Sub
 
     <Fact>
     Sub getRoleNameWiseListsRoles()
         Exec("insert into rsm_role_master values(3,'Cashier')")
-        Assert.Equal({"Cashier"}, Column(New Chat_datalayer("DE").getRoleNameWise()))
+        Dim chat As New Chat_datalayer("DE")
+        Assert.Equal({"Cashier"}, Column(chat.getRoleNameWise()))
+        Exec("drop table rsm_role_master")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.getRoleNameWise())
     End Sub
 
     <Fact>
@@ -45,6 +51,8 @@ Public Class DataLayerTests
         Assert.Equal(9L, chat.insertChatInfo(9, "it's", "I", "5", "/k"))
         Assert.Equal(3L, objCn.GetValueFromTbl("select count(*) from wns_chat_hdr", True, Nothing, 30))
         Assert.Equal({"c", "it's"}, Column(chat.getChatMessageList("9")))
+        Exec("drop table wns_chat_dtl")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.insertChatInfo(9, "d", "I", "5", "/k"))
     End Sub
 
     <Fact>
@@ -55,6 +63,8 @@ Public Class DataLayerTests
         chat.insertChatInfo(1, "alpha", "I", "5", "/k")
         Assert.Equal({"zeta", "alpha"}, Column(chat.getChatMessageList("1")))
         Assert.Null(chat.getChatMessageList("abc"))
+        Exec("drop table wns_chat_dtl")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.getChatMessageList("1"))
     End Sub
 
     <Fact>
@@ -63,6 +73,8 @@ Public Class DataLayerTests
         Assert.Null(chat.getCustomerId())
         Exec("insert into med_shop_mast values('C10')")
         Assert.Equal("C10", chat.getCustomerId())
+        Exec("drop table med_shop_mast")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.getCustomerId())
     End Sub
 
     <Fact>
@@ -72,6 +84,8 @@ Public Class DataLayerTests
         Assert.Equal("/customers/C10/users/eve", chat.genRoutingKey("U", "5", "C10"))
         Assert.Equal("/customers/C10/roles/Cashier", chat.genRoutingKey("R", "3", "C10"))
         Assert.Null(chat.genRoutingKey("X", "3", "C10"))
+        Exec("drop table rsm_role_master")
+        Assert.ThrowsAny(Of Exception)(Sub() chat.genRoutingKey("R", "3", "C10"))
     End Sub
 
     <Fact>
@@ -79,6 +93,8 @@ Public Class DataLayerTests
         SeedInbox()
         Assert.Equal({"three", "one"}, Column(New inboxview_datalayer("de").getmessageList()))
         Assert.Equal({"four"}, Column(New inboxview_datalayer("POS").getmessageList()))
+        Exec("drop table push_notify_list")
+        Assert.ThrowsAny(Of Exception)(Sub() Call New inboxview_datalayer("DE").getmessageList())
     End Sub
 
     <Fact>
@@ -86,6 +102,8 @@ Public Class DataLayerTests
         SeedInbox()
         Assert.Equal({"Ann Admin"}, Column(New inboxview_datalayer("DE").getLoginName()))
         Assert.Equal({"Eve Cash"}, Column(New inboxview_datalayer("POS").getLoginName()))
+        Exec("drop table current_user_login_info")
+        Assert.ThrowsAny(Of Exception)(Sub() Call New inboxview_datalayer("DE").getLoginName())
     End Sub
 
     <Fact>
@@ -95,11 +113,17 @@ Public Class DataLayerTests
         Assert.Equal("N", inbox.isVisibleNotify())
         inbox.InsertOptional("Y")
         Assert.Equal("Y", inbox.isVisibleNotify())
+        Exec("drop table rsm_employee_master")
+        Assert.ThrowsAny(Of Exception)(Sub() inbox.InsertOptional("N"))
+        Assert.ThrowsAny(Of Exception)(Sub() inbox.isVisibleNotify())
     End Sub
 
     <Fact>
     Sub wnsListsEveryUserId()
-        Assert.Equal({"admin", "eve", "bot"}, Column(New wns_datalayer.wns_dataLayer("DE").getmessageList()))
+        Dim wns As New wns_datalayer.wns_dataLayer("DE")
+        Assert.Equal({"admin", "eve", "bot"}, Column(wns.getmessageList()))
+        Exec("drop table rsm_employee_master")
+        Assert.ThrowsAny(Of Exception)(Sub() wns.getmessageList())
     End Sub
 
     <Fact>
@@ -108,5 +132,7 @@ Public Class DataLayerTests
         Dim wns As New wns_datalayer.wns_dataLayer("DE")
         wns.updateReadStatus(3)
         Assert.Equal({"", "", "Y", ""}, Column(objCn.GetDataTable("select coalesce(pnl_read_sts,'') from push_notify_list order by pnl_id", Nothing)))
+        Exec("drop table push_notify_list")
+        Assert.ThrowsAny(Of Exception)(Sub() wns.updateReadStatus(3))
     End Sub
 End Class
