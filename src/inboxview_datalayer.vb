@@ -1,9 +1,9 @@
 Public Class inboxview_datalayer
-    Dim _gftprdname As String
+    Dim _prdname As String
     Dim objCn As classConnection
     Public Sub New(ByVal prdname As String)
         InitApplicationPrep(prdname)
-        _gftprdname = prdname
+        _prdname = prdname
         initializeConnectionObject(prdname)
         Dim ldbdata As String = getLocalData("DBNAME", "LOCAL")
         objCn = New classConnection(ldbdata)
@@ -17,7 +17,7 @@ Public Class inboxview_datalayer
             ' The "DE" product always reads user 1's inbox. Others take the first user in the
             ' current login info whose counter matches the local system. Both skip rows with an
             ' empty message and list the newest first.
-            If _gftprdname.ToUpper = "DE" Then
+            If _prdname.ToUpper = "DE" Then
                 dtR = objCn.GetDataTable("select PNL_TITLE,PNL_MESSAGE,PNL_TS,PNL_ID,PNL_OTHERS from push_notify_list inner join PUSH_NOTIFY_LIST_USERWISE on push_notify_list.PNL_ID = PUSH_NOTIFY_LIST_USERWISE.PNLU_PNL_ID where PUSH_NOTIFY_LIST_USERWISE.PNLU_USERID = 1  and PNL_MESSAGE<>'' order by PNL_ID desc", Nothing)
             Else
                 dtR = objCn.GetDataTable("select PNL_TITLE,PNL_MESSAGE,PNL_TS,PNL_ID,PNL_OTHERS from push_notify_list inner join PUSH_NOTIFY_LIST_USERWISE on push_notify_list.PNL_ID = PUSH_NOTIFY_LIST_USERWISE.PNLU_PNL_ID where PUSH_NOTIFY_LIST_USERWISE.PNLU_USERID = ( select top 1 CULI_USER_ID from CURRENT_USER_LOGIN_INFO inner join med_local_system on CULI_COUNTER_CODE = mls_ctr_code)  and PNL_MESSAGE<>'' order by PNL_ID desc", Nothing)
@@ -31,7 +31,7 @@ Public Class inboxview_datalayer
     Public Function getLoginName() As DataTable
         Try
             Dim dtR As New DataTable
-            If _gftprdname.ToUpper = "DE" Then
+            If _prdname.ToUpper = "DE" Then
                 dtR = objCn.GetDataTable("select rem_fullname from CURRENT_USER_LOGIN_INFO inner join rsm_employee_master on CURRENT_USER_LOGIN_INFO.culi_user_id = rsm_employee_master.rem_emp_id and rem_emp_id=1 ", Nothing)
             Else
                 ' The name comes from the login row whose counter code matches the local system.
