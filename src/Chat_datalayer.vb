@@ -97,7 +97,6 @@ Public Class Chat_datalayer
     ''' Nothing.
     ''' </summary>
     Public Function genRoutingKey(ByVal UserOrRole As String, ByVal UserOrRoleId As String, ByVal CustomerId As String) As String
-        Dim dt As New DataTable
         Dim RKName As String
         Dim RoutingKey As String
         Dim qry As String

@@ -10,7 +10,6 @@ Public Class wns_dataLayer
     End Sub
     Public Function getmessageList() As DataTable
         Try
-            Dim dt As New DataTable
             ' Returns every employee's REM_EMP_USERID.
             Return objCn.GetDataTable("SELECT REM_EMP_USERID FROM RSM_EMPLOYEE_MASTER", Nothing)
         Catch ex As Exception
